@@ -23,7 +23,7 @@ Partial Class Questions_Question_Setup
             If Session("StaffID") <= 0 Then Response.Redirect("../Logout.aspx")
             objCnn = objDB.EstablishConnection()
             CountQuestionDefineData()
-            If Not Request.QueryString("QDDID") And IsNumeric(Request.QueryString("QDDID")) Then
+            If Not Request.QueryString("QDDID") Is Nothing And IsNumeric(Request.QueryString("QDDID")) Then
                 If Request.QueryString("action") = "deleted" Then
                     ' This is a soft delete. Rows stay in the table, and ViewReport only lists
                     ' rows with Deleted = 0.
