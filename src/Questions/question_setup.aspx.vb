@@ -145,7 +145,6 @@ Partial Class Questions_Question_Setup
         ElseIf e.CommandName = "cmDelete" Then
             Try
                 Dim ID As Integer = Result.DataKeys(Integer.Parse(e.CommandArgument.ToString())).Value.ToString()
-                Dim dtNews As New DataTable
                 Dim sql As String = "UPDATE QuestionDefineData SET Deleted=1"
                 sql &= " WHERE QDDID=" & ID
                 objDB.sqlExecute(sql, objCnn)
