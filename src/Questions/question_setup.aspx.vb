@@ -103,9 +103,9 @@ Partial Class Questions_Question_Setup
         If e.CommandName = "cmActive" Then
             Try
                 Dim ID As Integer = Result.DataKeys(Integer.Parse(e.CommandArgument.ToString())).Value.ToString()
-                Dim dtNews As New DataTable
-                dtNews = objDB.List("SELECT * FROM QuestionDefineData WHERE QDDID=" & ID, objCnn)
-                Dim Activated As Integer = dtNews.Rows(0).Item("Activated")
+                Dim dtQuestion As New DataTable
+                dtQuestion = objDB.List("SELECT * FROM QuestionDefineData WHERE QDDID=" & ID, objCnn)
+                Dim Activated As Integer = dtQuestion.Rows(0).Item("Activated")
 
                 ' Deactivating does not touch the five-question limit, so an active question is
                 ' switched off without a count.
