@@ -161,7 +161,7 @@ Partial Class Questions_Question_Setup
         If e.Row.RowType = DataControlRowType.DataRow Then
             ' Skips the blank placeholder row added by ShowNoResultFound, whose QDDID is DBNull.
             If Not IsDBNull(DataBinder.Eval(e.Row.DataItem, "QDDID")) Then
-                Dim UDDName, UDDStatus, UDDTypeName As Label
+                Dim UDDShopLink, UDDStatus, UDDTypeName As Label
                 Dim lnkActive, lnkDelete As LinkButton
                 lnkDelete = CType(e.Row.Cells(0).FindControl("lnkDelete"), LinkButton)
                 lnkDelete.Attributes.Add("OnClick", "javascript:return confirm('คุณต้องการลบคำถาม  : " & JsStringEncode(DataBinder.Eval(e.Row.DataItem, "QDDName")) & " ใช้หรือไม่')")
@@ -180,7 +180,7 @@ Partial Class Questions_Question_Setup
                 Dim Activated As Integer = DataBinder.Eval(e.Row.DataItem, "Activated")
                 UDDStatus = CType(e.Row.Cells(0).FindControl("UDDStatus"), Label)
                 UDDTypeName = CType(e.Row.Cells(0).FindControl("UDDTypeName"), Label)
-                UDDName = CType(e.Row.Cells(0).FindControl("UDDShopLink"), Label)
+                UDDShopLink = CType(e.Row.Cells(0).FindControl("UDDShopLink"), Label)
 
                 ' Types 1, 2 and 5 show the encoded type name as plain text. Types 3 and 4 link it
                 ' to the option pop-up for this QDDID.
@@ -190,7 +190,7 @@ Partial Class Questions_Question_Setup
                     UDDTypeName.Text = "<a href=""#"" OnClick=""JavaScript: newWindow = window.open( '../Questions/Question_Option.aspx?QDDID=" & DataBinder.Eval(e.Row.DataItem, "QDDID") & "', '', 'width=800,height=400,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=0' ); newWindow.focus()"">" & HttpUtility.HtmlEncode(Convert.ToString(DataBinder.Eval(e.Row.DataItem, "UDDTypeName"))) & "</a>"
                 End If
 
-                UDDName.Text = "<a href=""#"" OnClick=""JavaScript: newWindow = window.open( '../Questions/Question_Shoplink.aspx?QDDID=" & DataBinder.Eval(e.Row.DataItem, "QDDID") & "', '', 'width=800,height=400,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=0' ); newWindow.focus()"">กำหนดสาขา</a>"
+                UDDShopLink.Text = "<a href=""#"" OnClick=""JavaScript: newWindow = window.open( '../Questions/Question_Shoplink.aspx?QDDID=" & DataBinder.Eval(e.Row.DataItem, "QDDID") & "', '', 'width=800,height=400,toolbar=0,location=0,directories=0,status=0,menuBar=0,scrollBars=1,resizable=0' ); newWindow.focus()"">กำหนดสาขา</a>"
 
                 ' Only 0 and 1 get an icon. Any other value leaves the status label unchanged.
                 If Activated = 0 Then
