@@ -79,17 +79,17 @@ Partial Class Questions_Question_Setup
     '  << Count QuestionDefineData >>
     '  ****************************************************
     Function CountQuestionDefineData() As Boolean
-        Dim dtType As New DataTable
-        Dim AmountType As Integer = 0
+        Dim dtAmount As New DataTable
+        Dim AmountActivated As Integer = 0
         msg.InnerHtml = ""
-        dtType = objDB.List("SELECT COUNT(QDDID)As Amount FROM QuestionDefineData WHERE Deleted=0 AND Activated=1", objCnn)
+        dtAmount = objDB.List("SELECT COUNT(QDDID)As Amount FROM QuestionDefineData WHERE Deleted=0 AND Activated=1", objCnn)
         ' A DBNull count is treated as zero active questions.
-        If IsDBNull(dtType.Rows(0).Item("Amount")) Then
-            AmountType = 0
+        If IsDBNull(dtAmount.Rows(0).Item("Amount")) Then
+            AmountActivated = 0
         Else
-            AmountType = dtType.Rows(0).Item("Amount")
+            AmountActivated = dtAmount.Rows(0).Item("Amount")
         End If
-        If AmountType < 5 Then Return True Else Return False
+        If AmountActivated < 5 Then Return True Else Return False
     End Function
 
     '  << Pageining >>
