@@ -92,7 +92,7 @@ Partial Class Questions_Question_Setup
         If AmountActivated < 5 Then Return True Else Return False
     End Function
 
-    '  << Pageining >>
+    '  << Paging >>
     '  ****************************************************
     Protected Sub Result_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles Result.PageIndexChanging
         Result.PageIndex = e.NewPageIndex
@@ -102,7 +102,7 @@ Partial Class Questions_Question_Setup
     Protected Sub Result_RowCommand(ByVal sender As Object, ByVal e As GridViewCommandEventArgs) Handles Result.RowCommand
         If e.CommandName = "cmActive" Then
             Try
-                Dim ID As Integer = Result.DataKeys(Integer.Parse(e.CommandArgument.ToString())).Value.ToString()
+                Dim ID As Integer = Result.DataKeys(Integer.Parse(e.CommandArgument.ToString())).Value
                 Dim dtQuestion As New DataTable
                 dtQuestion = objDB.List("SELECT * FROM QuestionDefineData WHERE QDDID=" & ID, objCnn)
                 Dim Activated As Integer = dtQuestion.Rows(0).Item("Activated")
@@ -144,7 +144,7 @@ Partial Class Questions_Question_Setup
             End Try
         ElseIf e.CommandName = "cmDelete" Then
             Try
-                Dim ID As Integer = Result.DataKeys(Integer.Parse(e.CommandArgument.ToString())).Value.ToString()
+                Dim ID As Integer = Result.DataKeys(Integer.Parse(e.CommandArgument.ToString())).Value
                 Dim sql As String = "UPDATE QuestionDefineData SET Deleted=1"
                 sql &= " WHERE QDDID=" & ID
                 objDB.sqlExecute(sql, objCnn)
