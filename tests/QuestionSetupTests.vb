@@ -1,5 +1,5 @@
 ''' <summary>
-''' The jobs of shared/JOBS.md, through the site that run.sh serves and its MariaDB database. Each test
+''' The question setup page, through the site that run.sh serves and its MariaDB database. Each test
 ''' puts its own rows into the tables first; xunit runs the tests of one class one at a time.
 ''' </summary>
 Public Class QuestionSetupTests
@@ -57,14 +57,14 @@ Public Class QuestionSetupTests
     End Function
 
     <Fact>
-    Public Sub Job1_VisitorWithoutStaffIdIsSentToLogout()
+    Public Sub VisitorWithoutStaffIdIsSentToLogout()
         Assert.Equal("/Logout.aspx", GetPage(PageUrl).RequestMessage.RequestUri.AbsolutePath)
         Assert.Equal("/Logout.aspx", GetPage("Logout.aspx?StaffID=0").RequestMessage.RequestUri.AbsolutePath)
         Assert.Contains("id=""Result""", SignIn())
     End Sub
 
     <Fact>
-    Public Sub Job2_ListsQuestionsInOrderWithStatusTypeLinksAndPrompts()
+    Public Sub ListsQuestionsInOrderWithStatusTypeLinksAndPrompts()
         Exec("UPDATE Uddtype SET UDDTypeName=@p0 WHERE UddtypeID=1", "Text <1>")
         Dim ids As Integer() = {AddQuestion("Q <b>""x""'s", 1, 1, 1), AddQuestion("Second", 2, 0, 2), AddQuestion("Third", 3, 1, 3), AddQuestion("Fourth", 4, 0, 4), AddQuestion("Fifth", 5, 1, 5)}
         Exec("UPDATE QuestionDefineData SET Deleted=1 WHERE QDDID=@p0", AddQuestion("Gone", 1, 1, 0))
@@ -89,13 +89,13 @@ Public Class QuestionSetupTests
     End Sub
 
     <Fact>
-    Public Sub Job3_EmptyListShowsNoResultFound()
+    Public Sub EmptyListShowsNoResultFound()
         Exec("UPDATE QuestionDefineData SET Deleted=1 WHERE QDDID=@p0", AddQuestion("Gone", 1, 0, 1))
         Assert.Contains("<td align=""center"" colspan=""5"" style=""color:Red;"">NO RESULT FOUND!</td>", SignIn())
     End Sub
 
     <Fact>
-    Public Sub Job4_DeleteByLinkMarksTheQuestionDeleted()
+    Public Sub DeleteByLinkMarksTheQuestionDeleted()
         Dim kept As Integer = AddQuestion("Kept", 1, 0, 1), gone As Integer = AddQuestion("Gone", 1, 0, 2)
         SignIn()
         Dim page As String = GetPage(PageUrl & "?QDDID=" & gone & "&action=deleted").Content.ReadAsStringAsync().Result
@@ -108,7 +108,7 @@ Public Class QuestionSetupTests
     End Sub
 
     <Fact>
-    Public Sub Job5_SwitchKeepsAtMostFiveActive()
+    Public Sub SwitchKeepsAtMostFiveActive()
         Dim active As Integer() = Enumerable.Range(1, 5).Select(Function(i) AddQuestion("On " & i, 1, 1, i)).ToArray()
         Dim off As Integer = AddQuestion("Off", 1, 0, 6)
         Dim page As String = PostBack(SignIn(), Button(5, "lnkActive"))
@@ -125,7 +125,7 @@ Public Class QuestionSetupTests
     End Sub
 
     <Fact>
-    Public Sub Job6_DeleteFromTheGrid()
+    Public Sub DeleteFromTheGrid()
         Dim gone As Integer = AddQuestion("Gone", 1, 0, 1), kept As Integer = AddQuestion("Kept", 1, 0, 2)
         Dim page As String = PostBack(SignIn(), Button(0, "lnkDelete"))
         Assert.Contains(Saved, page)
@@ -135,7 +135,7 @@ Public Class QuestionSetupTests
     End Sub
 
     <Fact>
-    Public Sub Job7_PagingShowsTheNextPageAndItsButtonsActOnItsRows()
+    Public Sub PagingShowsTheNextPageAndItsButtonsActOnItsRows()
         Dim ids As Integer() = Enumerable.Range(1, 12).Select(Function(i) AddQuestion("Q" & i.ToString("00"), 1, 0, i)).ToArray()
         Dim page As String = PostBack(SignIn(), "Result", "Page$2")
         Assert.Contains("<td>Q11</td>", page)
